@@ -19,6 +19,8 @@ Public Class frmRegister
     ''' email is handed back.
     ''' </summary>
     Public Property RegisteredEmail As String = ""
+    ' Base URL of the registration API, from App.config
+    Private ReadOnly registerApiUrl As String = If(System.Configuration.ConfigurationManager.AppSettings("REGISTER_API_URL"), "https://api.vendor-portal.example/core/")
 
     ' Validates if password contains at least one letter and one number
     Private Function HasLetterAndNumber(password As String) As Boolean
@@ -337,7 +339,7 @@ Public Class frmRegister
                 ' PostAsync raises TaskCanceledException, which the timeout handler below catches.
                 httpClient.Timeout = TimeSpan.FromSeconds(30)
 
-                Dim response = Await httpClient.PostAsync("https://api.vendor-portal.example/core/register_user.php", content)
+                Dim response = Await httpClient.PostAsync($"{registerApiUrl}register_user.php", content)
                 Dim responseContent = Await response.Content.ReadAsStringAsync()
 
                 ' Both branches read the body as JSON with an optional "message" key. Success
@@ -422,7 +424,7 @@ Public Class frmRegister
                 httpClient.Timeout = TimeSpan.FromSeconds(15)
 
                 ' Send request to check email existence
-                Dim response = Await httpClient.GetAsync($"https://api.vendor-portal.example/core/check_email.php?email={Uri.EscapeDataString(email)}")
+                Dim response = Await httpClient.GetAsync($"{registerApiUrl}check_email.php?email={Uri.EscapeDataString(email)}")
                 If response.IsSuccessStatusCode Then
                     Dim responseContent = Await response.Content.ReadAsStringAsync()
                     Dim jsonResponse = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(responseContent)

@@ -10,7 +10,7 @@ Module modTrial
     ' Constants
     Public Const TRIAL_DAYS As Integer = 30
     Public Const TRIAL_FILE As String = "lib.xltc"
-    Public Const API_BASE_URL As String = "https://api.yourlicense-server.com/v1"
+    Public ReadOnly API_BASE_URL As String = If(System.Configuration.ConfigurationManager.AppSettings("API_BASE_URL"), "https://api.yourlicense-server.com/v1")
 
     ' Events
     Public Event TrialStatusChanged As EventHandler

@@ -45,6 +45,8 @@ Public Module Ui
             If args.Length = 1 Then f.SetValue(inst, args(0))
             Return f.GetValue(inst)
         End If
+        Dim p = t.GetProperty(name, flags)
+        If p IsNot Nothing Then Return p.GetValue(inst)
         Dim m = t.GetMethods(flags).First(Function(x) x.Name = name AndAlso x.GetParameters().Length = args.Length)
         Return m.Invoke(inst, args)
     End Function

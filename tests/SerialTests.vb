@@ -1,0 +1,26 @@
+Public Class SerialTests
+    <Fact>
+    Public Sub ManualPortReadsIndicatorFramesAndPostsTheAverage()
+        Dim home = FreshHome()
+        Dim api = Hosts.Api()
+        Using ind As New Indicator()
+            Dim frm = NewTerminal(home, configText:=ConfigText(ind.Port))
+            Try
+                Ui.Run(Sub()
+                           frm.radManual.Checked = True
+                           frm.txtPort.Text = ind.Port
+                           frm.btnConnect.PerformClick()
+                       End Sub)
+                Assert.True(WaitFor(Function() frm.btnConnect.Text = "Disconnect"), Ui.Run(Function() frm.lblStatus.Text))
+                Dim before = api.Weights.Count
+                ind.Send("W: 12")
+                ind.Send("ST,GS,+000018 kg")
+                Assert.True(WaitFor(Function() frm.lblData.Text = "15"), Ui.Run(Function() frm.lblData.Text))
+                Assert.True(WaitFor(Function() api.Weights.Count >= before + 2))
+                Assert.Equal({"12", "15"}, api.Weights.Skip(before).Select(Function(w) CStr(w.Item2("weight_value"))).ToArray())
+            Finally
+                Close(frm)
+            End Try
+        End Using
+    End Sub
+End Class
