@@ -47,8 +47,12 @@ Public Module Ui
         End If
         Dim p = t.GetProperty(name, flags)
         If p IsNot Nothing Then Return p.GetValue(inst)
-        Dim m = t.GetMethods(flags).First(Function(x) x.Name = name AndAlso x.GetParameters().Length = args.Length)
-        Return m.Invoke(inst, args)
+        While t IsNot Nothing
+            Dim m = t.GetMethods(flags).FirstOrDefault(Function(x) x.Name = name AndAlso x.GetParameters().Length = args.Length)
+            If m IsNot Nothing Then Return m.Invoke(inst, args)
+            t = t.BaseType
+        End While
+        Throw New MissingMemberException(name)
     End Function
 
     ''' <summary>Waits on the test thread until the condition, read on the UI thread, holds.</summary>
@@ -63,7 +67,7 @@ Public Module Ui
 End Module
 
 ''' <summary>
-''' Answers every message box that opens on the UI thread, and keeps its caption and text.
+''' Answers every message box and input box that opens on the UI thread, and keeps its caption and text.
 ''' </summary>
 Public Class BoxCloser
     Implements IDisposable
@@ -80,9 +84,9 @@ Public Class BoxCloser
         Try
             Ui.Run(Sub()
                        For Each frm In Application.OpenForms.Cast(Of Form)().ToList()
-                           If frm.GetType().Name = "MessageBoxForm" AndAlso frm.Visible Then
+                           If frm.Modal AndAlso frm.Visible AndAlso frm.GetType().Assembly IsNot GetType(ZenriRo.frmRegister).Assembly Then
                                SyncLock Seen
-                                   Seen.Add(frm.Text & ": " & CStr(Ui.Private_(frm, "msgbox_text")))
+                                   Seen.Add(frm.Text & ": " & If(frm.GetType().Name = "MessageBoxForm", CStr(Ui.Private_(frm, "msgbox_text")), ""))
                                End SyncLock
                                frm.DialogResult = Answer
                            End If
