@@ -236,7 +236,7 @@ Partial Class frmNewTerminal
         'lblBaudRate
         '
         Me.lblBaudRate.AutoSize = True
-        Me.lblBaudRate.Location = New System.Drawing.Point(17, 24)
+        Me.lblBaudRate.Location = New System.Drawing.Point(231, 24)
         Me.lblBaudRate.Name = "lblBaudRate"
         Me.lblBaudRate.Size = New System.Drawing.Size(58, 13)
         Me.lblBaudRate.TabIndex = 18
@@ -245,7 +245,7 @@ Partial Class frmNewTerminal
         'lblParity
         '
         Me.lblParity.AutoSize = True
-        Me.lblParity.Location = New System.Drawing.Point(17, 54)
+        Me.lblParity.Location = New System.Drawing.Point(231, 54)
         Me.lblParity.Name = "lblParity"
         Me.lblParity.Size = New System.Drawing.Size(33, 13)
         Me.lblParity.TabIndex = 19
@@ -254,7 +254,7 @@ Partial Class frmNewTerminal
         'lblStopBits
         '
         Me.lblStopBits.AutoSize = True
-        Me.lblStopBits.Location = New System.Drawing.Point(17, 84)
+        Me.lblStopBits.Location = New System.Drawing.Point(231, 84)
         Me.lblStopBits.Name = "lblStopBits"
         Me.lblStopBits.Size = New System.Drawing.Size(49, 13)
         Me.lblStopBits.TabIndex = 20
@@ -263,7 +263,7 @@ Partial Class frmNewTerminal
         'lblByteSize
         '
         Me.lblByteSize.AutoSize = True
-        Me.lblByteSize.Location = New System.Drawing.Point(231, 24)
+        Me.lblByteSize.Location = New System.Drawing.Point(17, 24)
         Me.lblByteSize.Name = "lblByteSize"
         Me.lblByteSize.Size = New System.Drawing.Size(51, 13)
         Me.lblByteSize.TabIndex = 21
@@ -272,7 +272,7 @@ Partial Class frmNewTerminal
         'lblBrand
         '
         Me.lblBrand.AutoSize = True
-        Me.lblBrand.Location = New System.Drawing.Point(231, 54)
+        Me.lblBrand.Location = New System.Drawing.Point(17, 54)
         Me.lblBrand.Name = "lblBrand"
         Me.lblBrand.Size = New System.Drawing.Size(35, 13)
         Me.lblBrand.TabIndex = 22
@@ -281,7 +281,7 @@ Partial Class frmNewTerminal
         'lblFormat
         '
         Me.lblFormat.AutoSize = True
-        Me.lblFormat.Location = New System.Drawing.Point(231, 84)
+        Me.lblFormat.Location = New System.Drawing.Point(17, 84)
         Me.lblFormat.Name = "lblFormat"
         Me.lblFormat.Size = New System.Drawing.Size(39, 13)
         Me.lblFormat.TabIndex = 23

@@ -605,7 +605,6 @@ Public Class frmNewTerminal
             AddHandler btnConnect.Click, AddressOf ToggleConnection
             AddHandler btnRefresh.Click, AddressOf RefreshPorts
             AddHandler btnClear.Click, AddressOf ClearLog
-            AddHandler btnSaveConfig.Click, AddressOf SaveConfig
 
             ' Set default selection
             radAuto.Checked = True

@@ -18,7 +18,10 @@ Public Module Ui
                                      marshal.CreateControl()
                                      Dim unused = marshal.Handle
                                      ready.Set()
-                                     Application.Run(New ApplicationContext())
+                                     ' Application.Exit (the tray's Exit) ends the loop: start it again.
+                                     While True
+                                         Application.Run(New ApplicationContext())
+                                     End While
                                  End Sub)
             th.IsBackground = True
             th.SetApartmentState(ApartmentState.STA)
