@@ -29,11 +29,15 @@ Public Module Hosts
     End Function
 
     ''' <summary>An empty folder for the test; the program's files (credentials, lib.xltc) go there.</summary>
+    Private lastHome As String
+
     Public Function FreshHome() As String
+        If lastHome IsNot Nothing Then Directory.Delete(lastHome, True)
         Dim home = Path.Combine(Path.GetTempPath(), "zenriro-test-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(home)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", home)
         Environment.CurrentDirectory = home
+        lastHome = home
         Return home
     End Function
 
