@@ -65,6 +65,9 @@ Public Class StartupTests
         Dim saved = File.ReadAllText(Path.Combine(home, "HyperTerminal", "credentials.dat"))
         Assert.Contains("Email=siti.rahayu@example.com", saved)
         Assert.Contains("APIToken=" & CStr(Hosts.Api().Users("siti.rahayu@example.com")("api_token")), saved)
+        Dim main = NewTerminal(home)
+        Assert.Equal("Logged in as: siti.rahayu@example.com", Ui.Run(Function() main.LabelStatus.Text))
+        Close(main)
     End Sub
 
     Friend Shared Sub Fill(reg As frmRegister, name As String, email As String, password As String)
