@@ -28,9 +28,9 @@ Public Module Hosts
         Return dir.FullName
     End Function
 
-    ''' <summary>An empty folder for the test; the program's files (credentials, lib.xltc) go there.</summary>
     Private lastHome As String
 
+    ''' <summary>An empty folder for the test; the program's files (credentials, lib.xltc) go there.</summary>
     Public Function FreshHome() As String
         If lastHome IsNot Nothing Then Directory.Delete(lastHome, True)
         Dim home = Path.Combine(Path.GetTempPath(), "zenriro-test-" & Guid.NewGuid().ToString("N"))
@@ -54,8 +54,8 @@ Public Module Hosts
     End Function
 
     ''' <summary>config.ini as the program writes it: Base64 of the eight values joined with "|".</summary>
-    Public Function ConfigText(port As String, Optional format As String = "Auto-Detect", Optional brand As String = "Generic") As String
-        Return Convert.ToBase64String(Text.Encoding.UTF8.GetBytes($"{port}|9600|None|1|8|{brand}|{format}|{ApiUrl}"))
+    Public Function ConfigText(port As String) As String
+        Return Convert.ToBase64String(Text.Encoding.UTF8.GetBytes($"{port}|9600|None|1|8|Generic|Auto-Detect|{ApiUrl}"))
     End Function
 
     Public Sub Close(frm As Form)

@@ -11,8 +11,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 Public Class ApiStub
-    ''' <summary>The last parameters saved for each device_id.</summary>
-    Public ReadOnly Parameters As New Dictionary(Of String, JArray)
+    ''' <summary>Each save_params.php body kept, with its device_id and parameters.</summary>
     Public ReadOnly ParamPosts As New List(Of JObject)
     ''' <summary>Each weight reading kept, with the Authorization header it came with.</summary>
     Public ReadOnly Weights As New List(Of Tuple(Of String, JObject))
@@ -35,10 +34,6 @@ Public Class ApiStub
         listener.Start()
         Dim th As New Thread(AddressOf Serve) With {.IsBackground = True}
         th.Start()
-    End Sub
-
-    Public Sub [Stop]()
-        listener.Close()
     End Sub
 
     Private Sub Serve()
@@ -99,7 +94,6 @@ Public Class ApiStub
             Return New With {.status = "error", .message = "Invalid parameters"}
         End If
         ParamPosts.Add(data)
-        Parameters(CStr(data("device_id"))) = DirectCast(data("parameters"), JArray)
         Return New With {.status = "success"}
     End Function
 
