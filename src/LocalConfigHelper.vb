@@ -4,7 +4,9 @@ Imports System.Text
 Imports Newtonsoft.Json
 
 Public Class LocalConfigHelper
-    Private Shared ReadOnly secretKey As String = "YOUR_SECRET_KEY" ' Change for production
+    ' The passphrase is no part of the program: it is the CONFIG_SECRET_KEY setting of App.config,
+    ' set for each installation.
+    Private Shared ReadOnly secretKey As String = System.Configuration.ConfigurationManager.AppSettings("CONFIG_SECRET_KEY")
 
     Public Shared Sub SaveEncryptedConfig(filePath As String, parameters As Dictionary(Of String, String))
         Dim json As String = JsonConvert.SerializeObject(parameters)

@@ -42,9 +42,9 @@ Public Module UserModule
             If System.IO.File.Exists(credentialsFile) Then
                 Dim lines = System.IO.File.ReadAllLines(credentialsFile)
                 For Each line In lines
-                    Dim parts = line.Split("="c)
-                    ' A value containing "=" splits into more than two parts, so that line is
-                    ' skipped and the field keeps its previous value.
+                    ' Split at the first "=" only, so a value such as a Base64 token keeps its own
+                    ' "=" signs. A line with no "=" is skipped.
+                    Dim parts = line.Split(New Char() {"="c}, 2)
                     If parts.Length = 2 Then
                         Select Case parts(0)
                             Case "UserID"

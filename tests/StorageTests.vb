@@ -13,9 +13,9 @@ Public Class StorageTests
         UserModule.LoadCredentials()
         Assert.Equal({"12", "tok", "dev", "a@b.co"}, {UserModule.UserID, UserModule.APIToken, UserModule.DeviceID, UserModule.Email})
 
-        IO.File.WriteAllText(file, "APIToken=abc=def" & Environment.NewLine & "Email=c@d.co")
+        IO.File.WriteAllText(file, "APIToken=abc=def==" & Environment.NewLine & "Email=c@d.co")
         UserModule.LoadCredentials()
-        Assert.Equal({"tok", "c@d.co"}, {UserModule.APIToken, UserModule.Email})
+        Assert.Equal({"abc=def==", "c@d.co"}, {UserModule.APIToken, UserModule.Email})
 
         UserModule.ClearCredentials()
         Assert.Equal({"", "", "", ""}, {UserModule.UserID, UserModule.APIToken, UserModule.DeviceID, UserModule.Email})
@@ -68,5 +68,8 @@ Public Class StorageTests
         LocalConfigHelper.SaveEncryptedConfig(file, values)
         Assert.DoesNotContain("s3cret-token", IO.File.ReadAllText(file))
         Assert.Equal(values, LocalConfigHelper.LoadEncryptedConfig(file))
+        ' The passphrase is the installation's setting, not one built into the program
+        Dim key = Configuration.ConfigurationManager.AppSettings("CONFIG_SECRET_KEY")
+        Assert.Equal(JsonConvert.SerializeObject(values), Ui.Private_(GetType(LocalConfigHelper), "DecryptString", IO.File.ReadAllText(file), key))
     End Sub
 End Class
