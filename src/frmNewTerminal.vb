@@ -51,6 +51,8 @@ Public Class frmNewTerminal
     ''' Empty at start, so the first numeric reading is always posted.
     ''' </summary>
     Private lastSentWeight As String = ""
+    ' The weight posts, run one after another on the thread pool
+    Private sendTask As Task = Task.CompletedTask
 
     ' Data buffer for accumulating incoming serial data
     Private dataBuffer As New StringBuilder()
@@ -536,7 +538,7 @@ Public Class frmNewTerminal
     Private Sub InitializePatterns()
         ' Generic (no filter) pattern
         patterns.Add("Generic", New List(Of Tuple(Of String, String)) From {
-        Tuple.Create("[-+]?\d*\.\d+|\d+", "Floating point number"),
+        Tuple.Create("[-+]?(?:\d*\.\d+|\d+)", "Floating point number"),
         Tuple.Create("[-+]?\d+", "Integer number"),
         Tuple.Create(".+", "Any text")
     })
@@ -800,10 +802,11 @@ Public Class frmNewTerminal
             End If
 
             Try
-                ' Get connection parameters based on port mode
-                selectedPort = If(portMode = "auto",
+                ' Get connection parameters based on port mode, read on the UI thread that owns the
+                ' controls
+                selectedPort = Me.Invoke(Function() If(portMode = "auto",
                                  cmbPort.SelectedItem.ToString(),
-                                 txtPort.Text)
+                                 txtPort.Text))
 
                 If String.IsNullOrEmpty(selectedPort) Then
                     UpdateStatus("Error: Belum memilih")
@@ -811,12 +814,14 @@ Public Class frmNewTerminal
                     Return
                 End If
 
-                baudRate = cmbBaudRate.SelectedItem.ToString()
-                parityName = cmbParity.SelectedItem.ToString()
-                stopBitsName = cmbStopBits.SelectedItem.ToString()
-                byteSize = cmbByteSize.SelectedItem.ToString()
-                deviceBrand = cmbBrand.SelectedItem.ToString()
-                dataFormat = cmbFormat.SelectedItem.ToString()
+                Me.Invoke(Sub()
+                              baudRate = cmbBaudRate.SelectedItem.ToString()
+                              parityName = cmbParity.SelectedItem.ToString()
+                              stopBitsName = cmbStopBits.SelectedItem.ToString()
+                              byteSize = cmbByteSize.SelectedItem.ToString()
+                              deviceBrand = cmbBrand.SelectedItem.ToString()
+                              dataFormat = cmbFormat.SelectedItem.ToString()
+                          End Sub)
 
                 ' Configure port
                 comPort.PortName = selectedPort
@@ -882,9 +887,9 @@ Public Class frmNewTerminal
             End If
 
             UpdateStatus("Disconnected")
-            ' "0" goes through the same path as a reading, so a zero enters the average and can be
-            ' posted.
-            UpdateData("0")
+            ' The display goes back to "0"; it is no reading, so it neither enters the average nor
+            ' is posted.
+            Me.Invoke(Sub() lblData.Text = "0")
 
             ' Re-enable parameter input after disconnection
             LockFormControls(False)
@@ -895,6 +900,11 @@ Public Class frmNewTerminal
 
     ' Lock/unlock form controls during connection
     Private Sub LockFormControls(lock As Boolean)
+        ' Called from the Connect and Disconnect worker threads
+        If Me.InvokeRequired Then
+            Me.Invoke(New Action(Of Boolean)(AddressOf LockFormControls), lock)
+            Return
+        End If
         Dim isEnabled As Boolean = Not lock
         cmbPort.Enabled = isEnabled
         cmbBaudRate.Enabled = isEnabled
@@ -1060,10 +1070,9 @@ Public Class frmNewTerminal
     ' Try to parse as numeric data (removing leading zeros)
     Private Function TryNumericParse(data As String) As String
         ' Find numeric pattern
-        Dim m As MatchCollection = Regex.Matches(data, "[-+]?\d*\.\d+|\d+")
-        ' Only the decimal branch of the pattern takes a sign, so "-1.5" gives "-1.5" but "-12"
-        ' gives "12". Only the first number counts: "ST,GS,+001250 kg" gives "001250", which
-        ' becomes "1250".
+        Dim m As MatchCollection = Regex.Matches(data, "[-+]?(?:\d*\.\d+|\d+)")
+        ' Both branches take a sign, so "-1.5" gives "-1.5" and "-12" gives "-12". Only the first
+        ' number counts: "ST,GS,+001250 kg" gives "+001250", which becomes "1250".
         If m.Count > 0 Then
             ' Process numeric strings to remove leading zeros
             Dim value As String = m(0).Value
@@ -1125,7 +1134,7 @@ Public Class frmNewTerminal
             Dim isNegative As Boolean = data.StartsWith("-")
 
             ' Remove sign temporarily
-            Dim numPart As String = If(isNegative, data.Substring(1), data)
+            Dim numPart As String = If(isNegative OrElse data.StartsWith("+"), data.Substring(1), data)
 
             ' Remove leading zeros
             Dim result As String = numPart.TrimStart("0"c)
@@ -1147,13 +1156,14 @@ Public Class frmNewTerminal
     ' Update displayed data
     Private Sub UpdateData(data As String)
         If Me.InvokeRequired Then
-            ' Invoke is synchronous, so the reader thread waits until the label update and any
-            ' server post finish.
+            ' Invoke is synchronous, so the reader thread waits until the label update finishes; the
+            ' server post runs on its own.
             Me.Invoke(New Action(Of String)(AddressOf UpdateData), data)
         Else
             ' FILTER: Average last 3 readings
             Dim detectedValue As Decimal
-            If Decimal.TryParse(data, detectedValue) Then
+            ' The indicator writes a dot for decimals, whatever the system culture.
+            If Decimal.TryParse(data, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, detectedValue) Then
                 ' Add to buffer
                 weightBuffer.Enqueue(detectedValue)
 
@@ -1174,7 +1184,9 @@ Public Class frmNewTerminal
 
                 ' Send to server if changed
                 If filteredData <> lastSentWeight Then
-                    SendWeightToServer(filteredData)
+                    ' Posted off the UI thread, in reading order, so a slow server holds neither the
+                    ' window nor the reader.
+                    sendTask = sendTask.ContinueWith(Sub(t) SendWeightToServer(filteredData), TaskScheduler.Default)
                     ' Recorded even when the post fails, because SendWeightToServer only logs
                     ' errors; the same weight is not posted again until the value changes.
                     lastSentWeight = filteredData
@@ -1216,7 +1228,7 @@ Public Class frmNewTerminal
                 .user_id = userId,
                 .weight_value = weight,
                 .unit = "kg",
-                .device_time = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
+                .device_time = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
             }
 
                 ' Send to server

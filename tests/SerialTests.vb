@@ -5,6 +5,8 @@ Public Class SerialTests
         Dim api = Hosts.Api()
         Using ind As New Indicator()
             Dim frm = NewTerminal(home, configText:=ConfigText(ind.Port))
+            ' As under a debugger: a control touched off its own thread throws
+            Control.CheckForIllegalCrossThreadCalls = True
             Try
                 Ui.Run(Sub()
                            frm.radManual.Checked = True
@@ -23,7 +25,12 @@ Public Class SerialTests
                 Ui.Run(Sub() frm.btnConnect.PerformClick())
                 Assert.True(WaitFor(Function() frm.btnConnect.Text = "Connect" AndAlso frm.btnConnect.Enabled))
                 Assert.Equal({True}, settings())
+                ' The display goes back to 0, and no weight is posted for it
+                Threading.Thread.Sleep(300)
+                Assert.Equal("0", Ui.Run(Function() frm.lblData.Text))
+                Assert.Equal(before + 2, api.Weights.Count)
             Finally
+                Control.CheckForIllegalCrossThreadCalls = False
                 Close(frm)
             End Try
         End Using

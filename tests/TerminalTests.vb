@@ -40,6 +40,8 @@ Public Class TerminalTests
     <InlineData("Auto-Detect", "{ ""w"" : 3 }", "{""w"":3}")>
     <InlineData("Auto-Detect", "ST,GS,+001250 kg", "1250")>
     <InlineData("Numeric", "W: 0042 kg", "42")>
+    <InlineData("Numeric", "W: -12 kg", "-12")>
+    <InlineData("Custom", "-12 kg", "-12")>
     <InlineData("JSON", "[1, 2]", "[1,2]")>
     <InlineData("JSON", "{broken}", "{broken}")>
     <InlineData("CSV", "12,kg,ST", "12 | kg | ST")>
@@ -83,12 +85,42 @@ Public Class TerminalTests
                                                                            End Function).ToArray()
                            End Function)
         Assert.Equal({"10", "11", "11", "11", "14"}, shown)
+        Assert.True(WaitFor(Function() api.Weights.Count >= before + 3))
         Dim posted = api.Weights.Skip(before).ToList()
         Assert.Equal({"10", "11", "14"}, posted.Select(Function(w) CStr(w.Item2("weight_value"))).ToArray())
         Assert.All(posted, Sub(w)
                                Assert.Equal("Bearer tok-9", w.Item1)
                                Assert.Equal("9", CStr(w.Item2("user_id")))
                            End Sub)
+
+        ' A decimal reading on a system whose culture groups digits with a dot
+        Dim culture = Globalization.CultureInfo.DefaultThreadCurrentCulture
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("id-ID")
+        Try
+            Assert.Equal("12", Ui.Run(Function()
+                                          Dim own = Threading.Thread.CurrentThread.CurrentCulture
+                                          Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("id-ID")
+                                          For i = 1 To 3
+                                              Ui.Private_(frm, "UpdateData", "12.4")
+                                          Next
+                                          Threading.Thread.CurrentThread.CurrentCulture = own
+                                          Return frm.lblData.Text
+                                      End Function))
+            Assert.True(WaitFor(Function() CStr(api.Weights.Last().Item2("weight_value")) = "12"))
+            Assert.Matches("^\d{4}-\d\d-\d\d \d\d:\d\d:\d\d$", CStr(api.Weights.Last().Item2("device_time")))
+        Finally
+            Globalization.CultureInfo.DefaultThreadCurrentCulture = culture
+        End Try
+
+        ' A server that takes the post and never answers holds up neither the window nor the reader
+        Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        silent.Start()
+        Ui.Private_(frm, "apiBaseUrl", $"http://127.0.0.1:{CType(silent.LocalEndpoint, Net.IPEndPoint).Port}/api/")
+        Dim watch = Diagnostics.Stopwatch.StartNew()
+        Ui.Run(Sub() Ui.Private_(frm, "UpdateData", "30"))
+        Assert.InRange(watch.ElapsedMilliseconds, 0, 2000)
+        silent.Stop()
+        Assert.True(DirectCast(Ui.Private_(frm, "sendTask"), Task).Wait(5000))
         Close(frm)
     End Sub
 
