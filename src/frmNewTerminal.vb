@@ -622,8 +622,10 @@ Public Class frmNewTerminal
     Private Sub SaveConfig(sender As Object, e As EventArgs)
         UpdateConfigFromUI()
         SaveConfigToFile()
-        SaveParametersToServer()
-        MessageBox.Show("Konfigurasi berhasil disimpan!", "Info", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        ' As in btnSaveConfig_Click, the box tells of a save that the server took
+        If SaveParametersToServer() Then
+            MessageBox.Show("Konfigurasi berhasil disimpan!", "Info", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End If
     End Sub
 
     ' Toggle between auto and manual port mode
@@ -724,6 +726,7 @@ Public Class frmNewTerminal
             ' Save patterns
             patterns("Custom") = newPatterns
         End If
+        frm.Dispose()
     End Sub
 
     ' Refresh COM ports (button handler)
