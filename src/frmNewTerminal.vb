@@ -103,7 +103,7 @@ Public Class frmNewTerminal
     End Sub
 
     ' NotifyIcon double click handler
-    Private Sub notifyIcon_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles trayIcon.DoubleClick
+    Private Sub trayIcon_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles trayIcon.DoubleClick
         ShowFromTray()
     End Sub
 
