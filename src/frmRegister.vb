@@ -455,8 +455,7 @@ Public Class frmRegister
                 httpClient.Timeout = TimeSpan.FromSeconds(10)
                 ' On any failure, or after 10 seconds, this returns "", and registration is still
                 ' sent with an empty ip_public.
-                Dim ip = Await httpClient.GetStringAsync("https://api.ipify.org")
-                Return ip
+                Return Await httpClient.GetStringAsync("https://api.ipify.org")
             End Using
         Catch
             Return ""
