@@ -345,7 +345,7 @@ Public Class frmNewTerminal
         End Try
     End Sub
 
-    ' Update UI from loaded config - DIPERBAIKI BAGIAN COM_PORT
+    ' Update UI from loaded config
     Private Sub UpdateUIFromConfig()
         Try
             LogMessage($"Loading config from file: {parameters.Count} parameters")
@@ -355,7 +355,7 @@ Public Class frmNewTerminal
                 LogMessage($"Config: {kvp.Key} = {kvp.Value}")
             Next
 
-            ' Set COM Port - DIPERBAIKI
+            ' Set COM Port
             If parameters.ContainsKey("com_port") Then
                 Dim savedPort As String = parameters("com_port")
 
@@ -1207,10 +1207,10 @@ Public Class frmNewTerminal
             Using client As New WebClient()
                 client.Headers(HttpRequestHeader.ContentType) = "application/json"
 
-                ' Get device ID and user ID from configuration - DIPERBAIKI
+                ' Get device ID, user ID and API token from UserModule
                 Dim deviceId As String = UserModule.DeviceID
                 Dim userId As String = UserModule.UserID
-                Dim apiToken As String = UserModule.APIToken ' Tambahkan API Token
+                Dim apiToken As String = UserModule.APIToken
 
                 ' Jika DeviceID atau UserID kosong, gunakan default
                 If String.IsNullOrEmpty(deviceId) Then
@@ -1225,7 +1225,7 @@ Public Class frmNewTerminal
                     LogMessage("User ID not found, using default")
                 End If
 
-                ' Prepare JSON data - sesuaikan dengan API
+                ' Prepare JSON data
                 Dim data = New With {
                 .device_id = deviceId,
                 .user_id = userId,
@@ -1318,7 +1318,7 @@ Public Class frmNewTerminal
         ' Load credentials from module
         UserModule.LoadCredentials()
 
-        ' Load config langsung tanpa proses chunk
+        ' Load config
         LoadOrCreateConfig()
 
         ' Refresh ports
